@@ -1,0 +1,20 @@
+' Starts the built program under mono, as a user runs it, and returns what it printed.
+Module ProgramRun
+
+    Function Run(stateFolder As String, ParamArray args As String()) As String
+        Dim exe As String = GetType(QuickFixEngineering).Assembly.Location
+        Dim info As New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args))
+        info.UseShellExecute = False
+        info.RedirectStandardInput = True
+        info.RedirectStandardOutput = True
+        info.WorkingDirectory = If(stateFolder, IO.Path.GetTempPath())
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
+            p.StandardInput.WriteLine()
+            p.StandardInput.Close()
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            Assert.True(p.WaitForExit(60000), "the program did not return")
+            Return output
+        End Using
+    End Function
+
+End Module
