@@ -796,11 +796,11 @@ Namespace ROOT.CIMV2.Win32
             
             Public Overridable Sub CopyTo(ByVal [array] As Array, ByVal index As Integer) Implements ICollection.CopyTo
                 ' The raw ManagementObjects are copied first, and then each slot is overwritten
-                ' with a wrapper. The target array must therefore accept both types; an Object()
-                ' array does.
+                ' with a wrapper, from index on. The target array must therefore accept both
+                ' types; an Object() array does.
                 Me.privColObj.CopyTo([array], index)
                 Dim nCtr As Integer
-                For nCtr = 0 To ([array].Length - 1)
+                For nCtr = index To (index + Me.Count - 1)
                     [array].SetValue(New QuickFixEngineering(CType([array].GetValue(nCtr),System.Management.ManagementObject)), nCtr)
                 Next
             End Sub
