@@ -44,7 +44,8 @@ Public Class WmiWrapperTests
         Dim written As New Date(2015, 11, 12, 10, 30, 0)
         Assert.Equal(written.AddMinutes(TimeZone.CurrentTimeZone.GetUtcOffset(written).TotalMinutes + 300), hotfix.InstallDate)
         Assert.Equal("Win32_QuickFixEngineering.HotFixID=""KB3102429"",ServicePackInEffect=""SP0""", hotfix.SystemProperties.RELPATH)
-        Assert.Equal("KB3102429", New QuickFixEngineering(hotfix.Path).HotFixID)
+        Dim listedPath As Management.ManagementPath = QuickFixEngineering.GetInstances().Cast(Of QuickFixEngineering).First().Path
+        Assert.Equal("KB3102429", New QuickFixEngineering(listedPath).HotFixID)
 
         Dim undatedFix As New QuickFixEngineering("KB2999226", "SP0")
         Assert.Equal(DateTime.MinValue, undatedFix.InstallDate)
