@@ -1,9 +1,5 @@
 Public Class DmtfDateTests
 
-    Private Shared Function LocalOffsetMinutes(at As Date) As Double
-        Return TimeZone.CurrentTimeZone.GetUtcOffset(at).TotalMinutes
-    End Function
-
     <Fact>
     Sub RoundTripKeepsTheMicroseconds()
         Dim original As Date = New Date(2015, 12, 15, 8, 9, 10).AddTicks(1234560)
@@ -22,7 +18,7 @@ Public Class DmtfDateTests
     <Fact>
     Sub UtcOffsetIsShiftedToTheLocalZone()
         Dim written As New Date(2015, 11, 12, 10, 30, 0)
-        Dim expected As Date = written.AddMinutes(LocalOffsetMinutes(written) + 300)
+        Dim expected As Date = written.AddMinutes(TimeZone.CurrentTimeZone.GetUtcOffset(written).TotalMinutes + 300)
         Assert.Equal(expected, QuickFixEngineering.ToDateTime("20151112103000.000000-300"))
     End Sub
 

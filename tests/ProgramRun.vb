@@ -1,4 +1,5 @@
-' Starts the built program under mono, as a user runs it, and returns what it printed.
+' Starts the built program under mono, as a user runs it, and returns what it printed; makes
+' the stand-ins' state folders.
 Module ProgramRun
 
     Function Run(stateFolder As String, ParamArray args As String()) As String
@@ -21,6 +22,11 @@ Module ProgramRun
             Assert.True(p.WaitForExit(60000), "the program did not return")
             Return output
         End Using
+    End Function
+
+    '''<summary>A new empty folder for the stand-ins' state.</summary>
+    Function NewStateFolder() As String
+        Return IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
     End Function
 
 End Module

@@ -3,8 +3,7 @@ Public Class RemovalProcedureTests
 
     <Fact>
     Sub UninstallsAndHidesThenFindsNothingLeft()
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = ProgramRun.NewStateFolder()
         Dim hotfixes As String = IO.Path.Combine(folder, "Win32_QuickFixEngineering.txt")
         Dim updates As String = IO.Path.Combine(folder, "WindowsUpdate.txt")
         IO.File.WriteAllLines(hotfixes, {"HotFixID=KB3102429" & vbTab & "ServicePackInEffect=SP0", "HotFixID=KB2999226" & vbTab & "ServicePackInEffect=SP0"})

@@ -6,8 +6,7 @@ Public Class WmiWrapperTests
     Private Const Undated As String = "HotFixID=KB2999226" & vbTab & "ServicePackInEffect=SP0" & vbTab & "Description=Security Update"
 
     Private Shared Sub UseMachine(ParamArray hotfixes As String())
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = ProgramRun.NewStateFolder()
         IO.File.WriteAllLines(IO.Path.Combine(folder, "Win32_QuickFixEngineering.txt"), hotfixes)
         Environment.SetEnvironmentVariable("STUBS_STATE_DIR", folder)
     End Sub
