@@ -146,13 +146,15 @@ Module Module1
         ' wusa's /kb: switch takes.
         KbNumStr = Mid(KbName, 3, KbName.Length - 2)
 
-        ShellArgStr = "wusa.exe /quiet /norestart /uninstall /kb:" & KbNumStr & ""
+        ShellArgStr = "/quiet /norestart /uninstall /kb:" & KbNumStr & ""
 
         ' Waiting for wusa to exit lets the search below see the state after the uninstall;
-        ' /norestart leaves the restart to the final message.
-        Shell(ShellArgStr, AppWinStyle.MinimizedFocus, True)
+        ' /norestart leaves the restart to the final message. wusa exits with 0, or with 3010
+        ' when a restart is needed, once the update is removed; any other code is a failure.
+        Dim Wusa As Process = Process.Start(New ProcessStartInfo("wusa.exe", ShellArgStr) With {.UseShellExecute = False})
+        Wusa.WaitForExit()
 
-        Return True
+        Return (Wusa.ExitCode = 0 OrElse Wusa.ExitCode = 3010)
 
     End Function
 
