@@ -1,4 +1,4 @@
-' Job 3: the program run with no argument, on a machine that the stand-ins hold.
+' The program run with no argument, on a machine that the stand-ins hold.
 Public Class RemovalProcedureTests
 
     <Fact>
