@@ -96,8 +96,6 @@ Module Module1
 
         For Each q As ROOT.CIMV2.Win32.QuickFixEngineering In ROOT.CIMV2.Win32.QuickFixEngineering.GetInstances
             If q.HotFixID = KbName Then
-                Dim mp As System.Management.ManagementPath
-                mp = q.Path
                 Return True
             End If
         Next
@@ -140,18 +138,18 @@ Module Module1
     End Function
 
     Public Function DesinstallerMaj(ByVal KbName As String) As Boolean
-        Dim ShellArgStr As String
+        Dim WusaArgStr As String
         Dim KbNumStr As String
         ' Mid is 1-based, so this drops the "KB" prefix: "KB3102429" becomes "3102429", the form
         ' wusa's /kb: switch takes.
         KbNumStr = Mid(KbName, 3, KbName.Length - 2)
 
-        ShellArgStr = "/quiet /norestart /uninstall /kb:" & KbNumStr & ""
+        WusaArgStr = "/quiet /norestart /uninstall /kb:" & KbNumStr
 
         ' Waiting for wusa to exit lets the search below see the state after the uninstall;
         ' /norestart leaves the restart to the final message. wusa exits with 0, or with 3010
         ' when a restart is needed, once the update is removed; any other code is a failure.
-        Dim Wusa As Process = Process.Start(New ProcessStartInfo("wusa.exe", ShellArgStr) With {.UseShellExecute = False})
+        Dim Wusa As Process = Process.Start(New ProcessStartInfo("wusa.exe", WusaArgStr) With {.UseShellExecute = False})
         Wusa.WaitForExit()
 
         Return (Wusa.ExitCode = 0 OrElse Wusa.ExitCode = 3010)
