@@ -82,7 +82,7 @@ Namespace ROOT.CIMV2.Win32
             Me.Initialize
             ' The passed object is kept by reference. Property reads and CommitObject act on the
             ' caller's ManagementObject.
-            If (Me.CheckIfProperClass(CType(theObject,System.Management.ManagementBaseObject)) = true) Then
+            If (Me.CheckIfProperClass(theObject) = true) Then
                 Me.PrivateLateBoundObject = theObject
                 Me.PrivateSystemProperties = New ManagementSystemProperties(Me.PrivateLateBoundObject)
                 Me.curObj = Me.PrivateLateBoundObject
@@ -399,7 +399,7 @@ Namespace ROOT.CIMV2.Win32
             ' Otherwise the object is created through the given scope and options and judged by
             ' its own __CLASS and __DERIVATION. Reading those properties binds it through WMI, so
             ' this costs a call to the service and fails if the object cannot be retrieved.
-            Return Me.CheckIfProperClass(CType(New System.Management.ManagementObject(mgmtScope, path, OptionsParam),System.Management.ManagementBaseObject))
+            Return Me.CheckIfProperClass(New System.Management.ManagementObject(mgmtScope, path, OptionsParam))
         End Function
         
         ' Private function to check validity of object type
@@ -435,7 +435,7 @@ Namespace ROOT.CIMV2.Win32
             Dim hour As Integer = initializer.Hour
             Dim minute As Integer = initializer.Minute
             Dim second As Integer = initializer.Second
-            Dim millisec As Long = 0
+            Dim subSecondTicks As Long = 0
             Dim resultDate As DateTime = DateTime.MinValue
             tempString = dmtfDate
             If (tempString Is Nothing) Then
@@ -484,16 +484,15 @@ Namespace ROOT.CIMV2.Win32
                     ' These six digits are microseconds. Multiplying by 10 turns them into 100 ns
                     ' ticks for the AddTicks call below, so 123456 becomes 1234560 ticks, or
                     ' 0.123456 s.
-                    millisec = Long.Parse(tempString) * 10
+                    subSecondTicks = Long.Parse(tempString) * 10
                 End If
-                If ((((((((year < 0)  _
+                If (((((((year < 0)  _
                             OrElse (month < 0))  _
                             OrElse (day < 0))  _
                             OrElse (hour < 0))  _
                             OrElse (minute < 0))  _
-                            OrElse (minute < 0))  _
                             OrElse (second < 0))  _
-                            OrElse (millisec < 0)) Then
+                            OrElse (subSecondTicks < 0)) Then
                     Throw New System.ArgumentOutOfRangeException
                 End If
             Catch e As System.Exception
@@ -507,16 +506,15 @@ Namespace ROOT.CIMV2.Win32
             ' with its own message. The millisecond argument is 0 because the sub-second part is
             ' added as ticks on the next line.
             resultDate = New DateTime(year, month, day, hour, minute, second, 0)
-            resultDate = resultDate.AddTicks(millisec)
+            resultDate = resultDate.AddTicks(subSecondTicks)
             ' The local offset is taken at the converted instant. Daylight saving in effect on
             ' that date, not on the current day, decides the shift.
             Dim tempTimeSpan As TimeSpan = TimeZone.CurrentTimeZone.GetUtcOffset(resultDate)
             Dim utcOffset As Integer = 0
             Dim utcOffsetMinutes As Integer = 0
-            ' TimeSpan ticks divided by 600000000 give minutes, since one minute is 600,000,000
-            ' ticks of 100 ns. The "/" divides as Double, and the assignment rounds to Long. A
-            ' local offset of +2 hours gives 120.
-            Dim tickOffset As Long = (tempTimeSpan.Ticks/600000000)
+            ' TimeSpan ticks divided by TicksPerMinute give minutes. The "/" divides as Double,
+            ' and the assignment rounds to Long. A local offset of +2 hours gives 120.
+            Dim localOffsetMinutes As Long = (tempTimeSpan.Ticks/TimeSpan.TicksPerMinute)
             ' Only the three offset digits are tested for the "***" wildcard. When they are
             ' starred, no zone shift is applied and the time is returned as written.
             tempString = dmtfDate.Substring(22, 3)
@@ -533,7 +531,7 @@ Namespace ROOT.CIMV2.Win32
                 ' offset re-expresses the time in this machine's zone. Example: a stamp ending
                 ' "+060" read where the local offset is 120 gets 60 minutes added. A stamp ending
                 ' "-300" read at offset 0 gets 300 minutes added.
-                utcOffsetMinutes = (tickOffset - utcOffset)
+                utcOffsetMinutes = (localOffsetMinutes - utcOffset)
                 resultDate = resultDate.AddMinutes(utcOffsetMinutes)
             End If
             Return resultDate
@@ -543,33 +541,33 @@ Namespace ROOT.CIMV2.Win32
         Public Shared Function ToDmtfDateTime(ByVal [date] As Date) As String
             Dim utcString As String = String.Empty
             Dim tempTimeSpan As TimeSpan = TimeZone.CurrentTimeZone.GetUtcOffset([date])
-            Dim tickOffset As Long = (tempTimeSpan.Ticks/600000000)
+            Dim localOffsetMinutes As Long = (tempTimeSpan.Ticks/TimeSpan.TicksPerMinute)
             ' The offset field holds only three digits, so offsets beyond 999 minutes cannot be
             ' written. In that case the time is converted to UTC and stamped "+000" instead.
-            If (System.Math.Abs(tickOffset) > 999) Then
+            If (System.Math.Abs(localOffsetMinutes) > 999) Then
                 [date] = [date].ToUniversalTime
                 utcString = "+000"
             Else
                 If (tempTimeSpan.Ticks >= 0) Then
                     ' Positive offsets are zero-padded to three digits: 60 minutes gives "+060",
                     ' and 330 gives "+330".
-                    utcString = String.Concat("+", CType((tempTimeSpan.Ticks/600000000),Long).ToString.PadLeft(3, ChrW(48)))
+                    utcString = String.Concat("+", localOffsetMinutes.ToString.PadLeft(3, "0"c))
                 Else
                     ' For negative offsets the minus sign is stripped from the number's text, the
                     ' digits are padded, and the sign is put back. So -60 becomes "-060" and -300
                     ' becomes "-300".
-                    Dim tempString As String = tickOffset.ToString
-                    utcString = String.Concat("-", tempString.Substring(1, (tempString.Length - 1)).PadLeft(3, ChrW(48)))
+                    Dim tempString As String = localOffsetMinutes.ToString
+                    utcString = String.Concat("-", tempString.Substring(1, (tempString.Length - 1)).PadLeft(3, "0"c))
                 End If
             End If
             ' Each field is zero-padded to its fixed width, so the layout matches what ToDateTime
             ' reads back.
-            Dim dmtfDateTime As String = [date].Year.ToString.PadLeft(4, ChrW(48))
-            dmtfDateTime = String.Concat(dmtfDateTime, [date].Month.ToString.PadLeft(2, ChrW(48)))
-            dmtfDateTime = String.Concat(dmtfDateTime, [date].Day.ToString.PadLeft(2, ChrW(48)))
-            dmtfDateTime = String.Concat(dmtfDateTime, [date].Hour.ToString.PadLeft(2, ChrW(48)))
-            dmtfDateTime = String.Concat(dmtfDateTime, [date].Minute.ToString.PadLeft(2, ChrW(48)))
-            dmtfDateTime = String.Concat(dmtfDateTime, [date].Second.ToString.PadLeft(2, ChrW(48)))
+            Dim dmtfDateTime As String = [date].Year.ToString.PadLeft(4, "0"c)
+            dmtfDateTime = String.Concat(dmtfDateTime, [date].Month.ToString.PadLeft(2, "0"c))
+            dmtfDateTime = String.Concat(dmtfDateTime, [date].Day.ToString.PadLeft(2, "0"c))
+            dmtfDateTime = String.Concat(dmtfDateTime, [date].Hour.ToString.PadLeft(2, "0"c))
+            dmtfDateTime = String.Concat(dmtfDateTime, [date].Minute.ToString.PadLeft(2, "0"c))
+            dmtfDateTime = String.Concat(dmtfDateTime, [date].Second.ToString.PadLeft(2, "0"c))
             dmtfDateTime = String.Concat(dmtfDateTime, ".")
             Dim initialDateTime As DateTime = New DateTime([date].Year, [date].Month, [date].Day, [date].Hour, [date].Minute, [date].Second, 0)
             ' Ticks below the whole second, times 1000, divided by TicksPerMillisecond (10,000),
@@ -581,7 +579,7 @@ Namespace ROOT.CIMV2.Win32
             If (microsecString.Length > 6) Then
                 microsecString = microsecString.Substring(0, 6)
             End If
-            dmtfDateTime = String.Concat(dmtfDateTime, microsecString.PadLeft(6, ChrW(48)))
+            dmtfDateTime = String.Concat(dmtfDateTime, microsecString.PadLeft(6, "0"c))
             dmtfDateTime = String.Concat(dmtfDateTime, utcString)
             Return dmtfDateTime
         End Function
