@@ -113,7 +113,7 @@ Namespace ROOT.CIMV2.Win32
         Public ReadOnly Property OriginatingNamespace() As String
             Get
                 ' Always reports root\cimv2, even when Scope points at another namespace.
-                Return "root\cimv2"
+                Return QuickFixEngineering.CreatedWmiNamespace
             End Get
         End Property
         
@@ -679,14 +679,14 @@ Namespace ROOT.CIMV2.Win32
             If (mgmtScope Is Nothing) Then
                 If (QuickFixEngineering.statMgmtScope Is Nothing) Then
                     mgmtScope = New System.Management.ManagementScope
-                    mgmtScope.Path.NamespacePath = "root\cimv2"
+                    mgmtScope.Path.NamespacePath = QuickFixEngineering.CreatedWmiNamespace
                 Else
                     mgmtScope = QuickFixEngineering.statMgmtScope
                 End If
             End If
             Dim pathObj As ManagementPath = New ManagementPath
-            pathObj.ClassName = "Win32_QuickFixEngineering"
-            pathObj.NamespacePath = "root\cimv2"
+            pathObj.ClassName = QuickFixEngineering.CreatedClassName
+            pathObj.NamespacePath = QuickFixEngineering.CreatedWmiNamespace
             Dim clsObject As ManagementClass = New ManagementClass(mgmtScope, pathObj, Nothing)
             If (enumOptions Is Nothing) Then
                 enumOptions = New EnumerationOptions
@@ -715,7 +715,7 @@ Namespace ROOT.CIMV2.Win32
             If (objMgmtScope Is Nothing) Then
                 If (QuickFixEngineering.statMgmtScope Is Nothing) Then
                     objMgmtScope = New System.Management.ManagementScope
-                    objMgmtScope.Path.NamespacePath = "root\cimv2"
+                    objMgmtScope.Path.NamespacePath = QuickFixEngineering.CreatedWmiNamespace
                 Else
                     objMgmtScope = QuickFixEngineering.statMgmtScope
                 End If
@@ -726,7 +726,7 @@ Namespace ROOT.CIMV2.Win32
             objEnumOptions.EnsureLocatable = true
             ' SelectQuery uses condition as the WHERE text, placed as given. A Nothing condition
             ' returns every instance, and a Nothing selectedProperties returns every property.
-            Dim ObjectSearcher As ManagementObjectSearcher = New ManagementObjectSearcher(objMgmtScope, New SelectQuery("Win32_QuickFixEngineering", condition, selectedProperties))
+            Dim ObjectSearcher As ManagementObjectSearcher = New ManagementObjectSearcher(objMgmtScope, New SelectQuery(QuickFixEngineering.CreatedClassName, condition, selectedProperties))
             ObjectSearcher.Options = objEnumOptions
             Return New QuickFixEngineeringCollection(ObjectSearcher.Get)
         End Function
